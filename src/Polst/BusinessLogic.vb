@@ -1,0 +1,201 @@
+Imports System.Configuration
+Imports System.IO
+Imports System.Net.Configuration
+Imports System.Net.Mail
+Imports System.Reflection
+Imports System.Web
+Imports System.Web.Configuration
+Imports Npgsql
+Imports Polst.Model
+
+Namespace Polst.BusinessLogic
+
+    ''' <summary>Reads and writes PolstDB, whose columns carry the names of the model's properties.</summary>
+    Friend Module Db
+
+        Private Function Open() As NpgsqlConnection
+            Dim connection As New NpgsqlConnection(ConfigurationManager.ConnectionStrings("PolstDB").ConnectionString)
+            connection.Open()
+            Return connection
+        End Function
+
+        Friend Function Load(Of T As New)(sql As String) As List(Of T)
+            Dim list As New List(Of T)
+            Using connection = Open(), command As New NpgsqlCommand(sql, connection), reader = command.ExecuteReader()
+                While reader.Read()
+                    Dim item As New T
+                    For i = 0 To reader.FieldCount - 1
+                        If Not reader.IsDBNull(i) Then
+                            GetType(T).GetProperty(reader.GetName(i), BindingFlags.IgnoreCase Or BindingFlags.Public Or BindingFlags.Instance).SetValue(item, reader.GetValue(i))
+                        End If
+                    Next
+                    list.Add(item)
+                End While
+            End Using
+            Return list
+        End Function
+
+        ''' <summary>Inserts the item into table when it has no Id yet, else updates the row with its Id.</summary>
+        Friend Sub Upsert(table As String, item As Object)
+            Dim properties = item.GetType().GetProperties()
+            Dim names = properties.Where(Function(p) p.Name <> "Id").Select(Function(p) p.Name).ToList()
+            Dim sql As String
+            If CInt(item.Id) = 0 Then
+                sql = String.Format("INSERT INTO {0} ({1}) VALUES ({2})", table, String.Join(", ", names), String.Join(", ", names.Select(Function(n) "@" & n)))
+            Else
+                sql = String.Format("UPDATE {0} SET {1} WHERE Id = @Id", table, String.Join(", ", names.Select(Function(n) n & " = @" & n)))
+            End If
+            Using connection = Open(), command As New NpgsqlCommand(sql, connection)
+                For Each p In properties
+                    command.Parameters.AddWithValue(p.Name, If(p.GetValue(item), DBNull.Value))
+                Next
+                command.ExecuteNonQuery()
+            End Using
+        End Sub
+
+    End Module
+
+    Public Class HospitalProvider
+        Public Function GetHospitals() As List(Of Hospital)
+            Return Db.Load(Of Hospital)("SELECT * FROM Hospital ORDER BY Id")
+        End Function
+
+        Public Function GetHospital(id As Integer) As Hospital
+            Return GetHospitals().SingleOrDefault(Function(h) h.Id = id)
+        End Function
+
+        Public Sub UpsertHospital(item As Hospital)
+            Db.Upsert("Hospital", item)
+        End Sub
+    End Class
+
+    Public Class MedicUnitProvider
+        Public Function GetMedicUnits() As List(Of MedicUnit)
+            Return Db.Load(Of MedicUnit)("SELECT * FROM MedicUnit ORDER BY Id")
+        End Function
+
+        Public Function GetMedicUnit(id As Integer) As MedicUnit
+            Return GetMedicUnits().SingleOrDefault(Function(m) m.Id = id)
+        End Function
+
+        Public Sub UpsertMedicUnit(item As MedicUnit)
+            Db.Upsert("MedicUnit", item)
+        End Sub
+    End Class
+
+    Public Class ProposedSenderProvider
+        Public Function GetProposedSenders() As List(Of ProposedSender)
+            Return Db.Load(Of ProposedSender)("SELECT * FROM ProposedSender ORDER BY Id")
+        End Function
+
+        Public Sub UpsertProposedSender(item As ProposedSender)
+            Db.Upsert("ProposedSender", item)
+        End Sub
+    End Class
+
+    Public Class SigningPhysProvider
+        Public Function GetSigningPhyss() As List(Of SigningPhys)
+            Return Db.Load(Of SigningPhys)("SELECT * FROM SigningPhys ORDER BY Id")
+        End Function
+
+        Public Sub UpsertSigningPhys(item As SigningPhys)
+            Db.Upsert("SigningPhys", item)
+        End Sub
+    End Class
+
+    Public Class PCPProvider
+        Public Function GetPCPs() As List(Of PCP)
+            Return Db.Load(Of PCP)("SELECT * FROM PCP ORDER BY Id")
+        End Function
+
+        Public Sub UpsertPCP(item As PCP)
+            Db.Upsert("PCP", item)
+        End Sub
+    End Class
+
+    Public Class NotFoundReasonProvider
+        Public Function GetNotFoundReasons() As List(Of NotFoundReason)
+            Return Db.Load(Of NotFoundReason)("SELECT * FROM NotFoundReason ORDER BY Id")
+        End Function
+
+        Public Sub UpsertNotFoundReason(item As NotFoundReason)
+            Db.Upsert("NotFoundReason", item)
+        End Sub
+    End Class
+
+    Public Class RequestReasonProvider
+        Public Function GetRequestReasons() As List(Of RequestReason)
+            Return Db.Load(Of RequestReason)("SELECT * FROM RequestReason ORDER BY Id")
+        End Function
+
+        Public Sub UpsertRequestReason(item As RequestReason)
+            Db.Upsert("RequestReason", item)
+        End Sub
+    End Class
+
+    Public Class SignatureRelationshipProvider
+        Public Function GetSignatureRelationships() As List(Of SignatureRelationship)
+            Return Db.Load(Of SignatureRelationship)("SELECT * FROM SignatureRelationship ORDER BY Id")
+        End Function
+
+        Public Sub UpsertSignatureRelationship(item As SignatureRelationship)
+            Db.Upsert("SignatureRelationship", item)
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' The PolstDB list cache: the lookup lists that the pages' drop-downs bind to, kept in the
+    ''' ASP.NET cache until ClearPolstDBListCache.
+    ''' </summary>
+    Public Class CacheProvider
+        Private Shared ReadOnly Lists As String() = {"State", "County", "Cert"}
+
+        Public Function GetStates() As List(Of State)
+            Return Cached(Of State)("State")
+        End Function
+
+        Public Function GetCounties() As List(Of County)
+            Return Cached(Of County)("County")
+        End Function
+
+        Public Function GetCerts() As List(Of Cert)
+            Return Cached(Of Cert)("Cert")
+        End Function
+
+        Private Shared Function Cached(Of T As New)(table As String) As List(Of T)
+            Dim list = TryCast(HttpRuntime.Cache("PolstDB." & table), List(Of T))
+            If list Is Nothing Then
+                list = Db.Load(Of T)("SELECT Id, Name FROM " & table & " ORDER BY Name")
+                HttpRuntime.Cache.Insert("PolstDB." & table, list)
+            End If
+            Return list
+        End Function
+
+        Public Sub ClearPolstDBListCache()
+            For Each table In Lists
+                HttpRuntime.Cache.Remove("PolstDB." & table)
+            Next
+        End Sub
+    End Class
+
+    ''' <summary>E-mails an error report under web.config's mail settings.</summary>
+    Public Class ErrorHandler
+        Public Sub SendErrorEmail(ex As Exception)
+            ' Mono's SmtpClient does not read mailSettings itself, so they are applied here.
+            Dim settings = CType(WebConfigurationManager.GetSection("system.net/mailSettings/smtp"), SmtpSection)
+            Dim body = ex.Message & vbCrLf & ex.StackTrace
+            If HttpContext.Current IsNot Nothing Then body = HttpContext.Current.Request.Url.ToString() & vbCrLf & body
+            Using message As New MailMessage(settings.From, ConfigurationManager.AppSettings("ErrorEmailTo"), "POLST lists error", body),
+                  client As New SmtpClient With {.DeliveryMethod = settings.DeliveryMethod}
+                If settings.DeliveryMethod = SmtpDeliveryMethod.Network Then
+                    client.Host = settings.Network.Host
+                    client.Port = settings.Network.Port
+                Else
+                    client.PickupDirectoryLocation = Path.Combine(HttpRuntime.AppDomainAppPath, settings.SpecifiedPickupDirectory.PickupDirectoryLocation)
+                End If
+                client.Send(message)
+            End Using
+        End Sub
+    End Class
+
+End Namespace
