@@ -13,7 +13,7 @@ PAGES="Hospital MedicUnit PCP NotFoundReason RequestReason SignatureRelationship
 missing=()
 command -v mono >/dev/null || missing+=(mono-complete)
 command -v fastcgi-mono-server4 >/dev/null || missing+=(mono-fastcgi-server4)
-command -v nginx >/dev/null || [ -x /usr/sbin/nginx ] || missing+=(nginx-light)
+[ -x /usr/sbin/nginx ] || missing+=(nginx-light)
 command -v pg_ctlcluster >/dev/null || missing+=(postgresql)
 if [ ${#missing[@]} -gt 0 ]; then
   apt-get update -qq
@@ -45,7 +45,7 @@ mkdir -p "$RUN" src/App_Data/mail
 sed -e "s#@RUN@#$RUN#g; s#@SITE@#$ROOT/src#; s#@PORT@#$PORT#; s#@FASTCGI_PORT@#$FASTCGI_PORT#" nginx.conf > "$RUN/nginx.conf"
 fastcgi-mono-server4 /applications=/:"$ROOT/src" /socket=tcp:127.0.0.1:"$FASTCGI_PORT" > "$RUN/fastcgi.log" 2>&1 &
 pids+=($!)
-nginx -c "$RUN/nginx.conf" &
+/usr/sbin/nginx -c "$RUN/nginx.conf" &
 pids+=($!)
 for _ in $(seq 60); do
   curl -sf -o /dev/null "http://127.0.0.1:$PORT/Hospital.aspx" && break
