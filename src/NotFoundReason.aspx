@@ -26,7 +26,7 @@
 </telerik:RadGrid>
 </asp:Panel>
 <asp:ObjectDataSource ID="ods1" runat="server" TypeName="Polst.BusinessLogic.NotFoundReasonProvider" DataObjectTypeName="Polst.Model.NotFoundReason"
-  SelectMethod="GetNotFoundReasons" InsertMethod="UpsertNotFoundReason" UpdateMethod="UpsertNotFoundReason" />
+  SelectMethod="GetAll" InsertMethod="Upsert" UpdateMethod="Upsert" />
 </form>
 </body>
 </html>

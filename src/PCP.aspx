@@ -26,7 +26,7 @@
 </telerik:RadGrid>
 </asp:Panel>
 <asp:ObjectDataSource ID="ods1" runat="server" TypeName="Polst.BusinessLogic.PCPProvider" DataObjectTypeName="Polst.Model.PCP"
-  SelectMethod="GetPCPs" InsertMethod="UpsertPCP" UpdateMethod="UpsertPCP" />
+  SelectMethod="GetAll" InsertMethod="Upsert" UpdateMethod="Upsert" />
 </form>
 </body>
 </html>

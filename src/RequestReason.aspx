@@ -26,7 +26,7 @@
 </telerik:RadGrid>
 </asp:Panel>
 <asp:ObjectDataSource ID="ods1" runat="server" TypeName="Polst.BusinessLogic.RequestReasonProvider" DataObjectTypeName="Polst.Model.RequestReason"
-  SelectMethod="GetRequestReasons" InsertMethod="UpsertRequestReason" UpdateMethod="UpsertRequestReason" />
+  SelectMethod="GetAll" InsertMethod="Upsert" UpdateMethod="Upsert" />
 </form>
 </body>
 </html>

@@ -26,7 +26,7 @@
 </telerik:RadGrid>
 </asp:Panel>
 <asp:ObjectDataSource ID="ods1" runat="server" TypeName="Polst.BusinessLogic.SignatureRelationshipProvider" DataObjectTypeName="Polst.Model.SignatureRelationship"
-  SelectMethod="GetSignatureRelationships" InsertMethod="UpsertSignatureRelationship" UpdateMethod="UpsertSignatureRelationship" />
+  SelectMethod="GetAll" InsertMethod="Upsert" UpdateMethod="Upsert" />
 </form>
 </body>
 </html>

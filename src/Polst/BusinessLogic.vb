@@ -55,92 +55,87 @@ Namespace Polst.BusinessLogic
 
     End Module
 
+    ''' <summary>Lists and saves the records of the table named after T, in the order they were added.</summary>
+    Public Class ListProvider(Of T As New)
+        Public Function GetAll() As List(Of T)
+            Return Db.Load(Of T)("SELECT * FROM " & GetType(T).Name & " ORDER BY Id")
+        End Function
+
+        Public Sub Upsert(item As T)
+            Db.Upsert(GetType(T).Name, item)
+        End Sub
+    End Class
+
     Public Class HospitalProvider
+        Inherits ListProvider(Of Hospital)
+
         Public Function GetHospitals() As List(Of Hospital)
-            Return Db.Load(Of Hospital)("SELECT * FROM Hospital ORDER BY Id")
+            Return GetAll()
         End Function
 
         Public Function GetHospital(id As Integer) As Hospital
-            Return GetHospitals().SingleOrDefault(Function(h) h.Id = id)
+            Return GetAll().SingleOrDefault(Function(h) h.Id = id)
         End Function
 
         Public Sub UpsertHospital(item As Hospital)
-            Db.Upsert("Hospital", item)
+            Upsert(item)
         End Sub
     End Class
 
     Public Class MedicUnitProvider
+        Inherits ListProvider(Of MedicUnit)
+
         Public Function GetMedicUnits() As List(Of MedicUnit)
-            Return Db.Load(Of MedicUnit)("SELECT * FROM MedicUnit ORDER BY Id")
+            Return GetAll()
         End Function
 
         Public Function GetMedicUnit(id As Integer) As MedicUnit
-            Return GetMedicUnits().SingleOrDefault(Function(m) m.Id = id)
+            Return GetAll().SingleOrDefault(Function(m) m.Id = id)
         End Function
 
         Public Sub UpsertMedicUnit(item As MedicUnit)
-            Db.Upsert("MedicUnit", item)
+            Upsert(item)
         End Sub
     End Class
 
     Public Class ProposedSenderProvider
+        Inherits ListProvider(Of ProposedSender)
+
         Public Function GetProposedSenders() As List(Of ProposedSender)
-            Return Db.Load(Of ProposedSender)("SELECT * FROM ProposedSender ORDER BY Id")
+            Return GetAll()
         End Function
 
         Public Sub UpsertProposedSender(item As ProposedSender)
-            Db.Upsert("ProposedSender", item)
+            Upsert(item)
         End Sub
     End Class
 
     Public Class SigningPhysProvider
+        Inherits ListProvider(Of SigningPhys)
+
         Public Function GetSigningPhyss() As List(Of SigningPhys)
-            Return Db.Load(Of SigningPhys)("SELECT * FROM SigningPhys ORDER BY Id")
+            Return GetAll()
         End Function
 
         Public Sub UpsertSigningPhys(item As SigningPhys)
-            Db.Upsert("SigningPhys", item)
+            Upsert(item)
         End Sub
     End Class
 
     Public Class PCPProvider
-        Public Function GetPCPs() As List(Of PCP)
-            Return Db.Load(Of PCP)("SELECT * FROM PCP ORDER BY Id")
-        End Function
-
-        Public Sub UpsertPCP(item As PCP)
-            Db.Upsert("PCP", item)
-        End Sub
+        Inherits ListProvider(Of PCP)
     End Class
 
     Public Class NotFoundReasonProvider
-        Public Function GetNotFoundReasons() As List(Of NotFoundReason)
-            Return Db.Load(Of NotFoundReason)("SELECT * FROM NotFoundReason ORDER BY Id")
-        End Function
-
-        Public Sub UpsertNotFoundReason(item As NotFoundReason)
-            Db.Upsert("NotFoundReason", item)
-        End Sub
+        Inherits ListProvider(Of NotFoundReason)
     End Class
 
     Public Class RequestReasonProvider
-        Public Function GetRequestReasons() As List(Of RequestReason)
-            Return Db.Load(Of RequestReason)("SELECT * FROM RequestReason ORDER BY Id")
-        End Function
-
-        Public Sub UpsertRequestReason(item As RequestReason)
-            Db.Upsert("RequestReason", item)
-        End Sub
+        Inherits ListProvider(Of RequestReason)
     End Class
 
     Public Class SignatureRelationshipProvider
-        Public Function GetSignatureRelationships() As List(Of SignatureRelationship)
-            Return Db.Load(Of SignatureRelationship)("SELECT * FROM SignatureRelationship ORDER BY Id")
-        End Function
-
-        Public Sub UpsertSignatureRelationship(item As SignatureRelationship)
-            Db.Upsert("SignatureRelationship", item)
-        End Sub
+        Inherits ListProvider(Of SignatureRelationship)
     End Class
 
     ''' <summary>

@@ -10,7 +10,6 @@ Public Class GridBoundColumn
 End Class
 
 ''' <summary>The settings of the grid's table, and its page, sort and form state.</summary>
-<ParseChildren(True)>
 Public Class GridTableView
     <TypeConverter(GetType(StringArrayConverter))>
     Public Property DataKeyNames As String() = New String() {}
