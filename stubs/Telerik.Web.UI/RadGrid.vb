@@ -227,7 +227,7 @@ Public Class RadGrid
         End If
         Select Case name
             Case EditCommandName
-                EditIndex = CType(item, GridItem).ItemIndex
+                EditIndex = item.ItemIndex
                 view.IsItemInserted = False
             Case InitInsertCommandName
                 view.IsItemInserted = True
