@@ -42,8 +42,6 @@ Public Class RadGrid
     ' The data given in this request, unfiltered and unsorted.
     Private _data As IList
     Private _items As New List(Of GridEditableItem)
-    Private _builtEditIndex As Integer = -1
-    Private _builtInserted As Boolean
 
     Protected Overrides ReadOnly Property TagKey As HtmlTextWriterTag
         Get
@@ -158,8 +156,6 @@ Public Class RadGrid
             pager.Cells.Add(New TableCell With {.ColumnSpan = columns.Count + 1, .Text = String.Join(" ", links)})
             table.Rows.Add(pager)
         End If
-        _builtEditIndex = EditIndex
-        _builtInserted = MasterTableView.IsItemInserted
         ChildControlsCreated = True
     End Sub
 
@@ -220,11 +216,8 @@ Public Class RadGrid
             Case "Sort"
                 RaiseEvent SortCommand(Me, New GridSortCommandEventArgs)
         End Select
-        If e.Canceled Then
-            ' The form stays as the handler left it, with the entries posted.
-            If EditIndex <> _builtEditIndex OrElse view.IsItemInserted <> _builtInserted Then Refresh()
-            Return
-        End If
+        ' Canceled: the form stays as the handler left it, with the entries posted.
+        If e.Canceled Then Return
         Select Case name
             Case EditCommandName
                 EditIndex = item.ItemIndex
