@@ -19,18 +19,21 @@ Namespace Polst.BusinessLogic
             Return connection
         End Function
 
-        Friend Function Load(Of T As New)(sql As String) As List(Of T)
+        ''' <summary>The rows that sql selects; where id is given, it is the value of the parameter @Id.</summary>
+        Friend Function Load(Of T As New)(sql As String, Optional id As Integer? = Nothing) As List(Of T)
             Dim list As New List(Of T)
-            Using connection = Open(), command As New NpgsqlCommand(sql, connection), reader = command.ExecuteReader()
-                While reader.Read()
-                    Dim item As New T
-                    For i = 0 To reader.FieldCount - 1
-                        If Not reader.IsDBNull(i) Then
-                            GetType(T).GetProperty(reader.GetName(i), BindingFlags.IgnoreCase Or BindingFlags.Public Or BindingFlags.Instance).SetValue(item, reader.GetValue(i))
-                        End If
-                    Next
-                    list.Add(item)
-                End While
+            Using connection = Open(), command As New NpgsqlCommand(sql, connection)
+                If id.HasValue Then command.Parameters.AddWithValue("Id", id.Value)
+                Using reader = command.ExecuteReader()
+                    Dim properties = Enumerable.Range(0, reader.FieldCount).Select(Function(i) GetType(T).GetProperty(reader.GetName(i), BindingFlags.IgnoreCase Or BindingFlags.Public Or BindingFlags.Instance)).ToArray()
+                    While reader.Read()
+                        Dim item As New T
+                        For i = 0 To reader.FieldCount - 1
+                            If Not reader.IsDBNull(i) Then properties(i).SetValue(item, reader.GetValue(i))
+                        Next
+                        list.Add(item)
+                    End While
+                End Using
             End Using
             Return list
         End Function
@@ -64,6 +67,10 @@ Namespace Polst.BusinessLogic
         Public Sub Upsert(item As T)
             Db.Upsert(GetType(T).Name, item)
         End Sub
+
+        Protected Function GetById(id As Integer) As T
+            Return Db.Load(Of T)("SELECT * FROM " & GetType(T).Name & " WHERE Id = @Id", id).SingleOrDefault()
+        End Function
     End Class
 
     Public Class HospitalProvider
@@ -74,7 +81,7 @@ Namespace Polst.BusinessLogic
         End Function
 
         Public Function GetHospital(id As Integer) As Hospital
-            Return GetAll().SingleOrDefault(Function(h) h.Id = id)
+            Return GetById(id)
         End Function
 
         Public Sub UpsertHospital(item As Hospital)
@@ -90,7 +97,7 @@ Namespace Polst.BusinessLogic
         End Function
 
         Public Function GetMedicUnit(id As Integer) As MedicUnit
-            Return GetAll().SingleOrDefault(Function(m) m.Id = id)
+            Return GetById(id)
         End Function
 
         Public Sub UpsertMedicUnit(item As MedicUnit)
