@@ -134,7 +134,7 @@ Public Class RadGrid
         Dim addRow As New TableRow
         addRow.Cells.Add(New TableCell With {.ColumnSpan = columns.Count + 1, .Text = Link(InitInsertCommandName, "Add new record")})
         table.Rows.Add(addRow)
-        If MasterTableView.IsItemInserted Then AddForm(table, -1, Nothing, page IsNot Nothing, Nothing)
+        If MasterTableView.IsItemInserted Then AddForm(table, -1, Nothing, page)
         Dim keyCount = MasterTableView.DataKeyNames.Length
         For i = 0 To _rows.Count - 1
             Dim values = CType(_rows(i), Object())
@@ -145,7 +145,7 @@ Public Class RadGrid
             item.Cells.Add(New TableCell With {.Text = Link(EditCommandName & "$" & i, "Edit")})
             table.Rows.Add(item)
             _items.Add(item)
-            If i = EditIndex Then AddForm(table, i, item.Keys, page IsNot Nothing, If(page Is Nothing, Nothing, page(i)))
+            If i = EditIndex Then AddForm(table, i, item.Keys, page)
         Next
         If AllowPaging AndAlso MasterTableView.PageCount > 1 Then
             Dim links As New List(Of String)
@@ -159,15 +159,16 @@ Public Class RadGrid
         ChildControlsCreated = True
     End Sub
 
-    ''' <summary>Adds the form for the row at index (-1: a new record), bound to dataItem unless it keeps the entries posted.</summary>
-    Private Sub AddForm(table As Table, index As Integer, keys As Object(), bind As Boolean, dataItem As Object)
-        Dim form As New GridEditFormItem(Me, index, keys) With {.ID = If(index < 0, "insertForm", "editForm"), .DataItem = dataItem}
+    ''' <summary>Adds the form for the row at index (-1: a new record), bound to its record where page holds the records of this request, else keeping the entries posted.</summary>
+    Private Sub AddForm(table As Table, index As Integer, keys As Object(), page As IList)
+        Dim form As New GridEditFormItem(Me, index, keys) With {.ID = If(index < 0, "insertForm", "editForm")}
+        If page IsNot Nothing AndAlso index >= 0 Then form.DataItem = page(index)
         Dim cell As New TableCell With {.ColumnSpan = MasterTableView.Columns.Count + 1}
         form.Cells.Add(cell)
         MasterTableView.FormTemplate.InstantiateIn(cell)
         HideButton(cell, If(index < 0, UpdateCommandName, InsertCommandName))
         table.Rows.Add(form)
-        If bind Then form.DataBind()
+        If page IsNot Nothing Then form.DataBind()
     End Sub
 
     Private Shared Sub HideButton(parent As Control, commandName As String)
