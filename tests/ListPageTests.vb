@@ -53,7 +53,7 @@ Public Class ListPageTests
         Assert.Contains(Duplicate, doc)
         Assert.Equal("2", Query("SELECT count(*) FROM ProposedSender WHERE lower(Name) LIKE lower($1)", run & "%"))
         Assert.Equal(run & " Two", Query("SELECT Name FROM ProposedSender WHERE City = 'Eugene' AND Name LIKE $1", run & "%"))
-        AddRecord(Page, doc, "txtName", " ", "txtCity", run)
+        AddRecord(Page, doc, "txtName", "", "txtCity", run)
         Assert.Equal("0", Query("SELECT count(*) FROM ProposedSender WHERE City = $1", run))
     End Sub
 
