@@ -255,7 +255,7 @@ Partial Public Class Apps_Lists_Hospital
             Select Case e.CommandName
                 Case "InitInsert"
                     BindGrid()
-                Case "Insert"
+                Case RadGrid.InsertCommandName
                     cache.ClearPolstDBListCache()
                 Case "Update"
                     cache.ClearPolstDBListCache()

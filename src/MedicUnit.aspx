@@ -32,7 +32,7 @@
       Zip <asp:TextBox ID="txtZip" runat="server" Text='<%# Bind("Zip") %>' />
       Phone <telerik:RadMaskedTextBox ID="txtPhoneNumber" runat="server" Text='<%# Bind("Phone") %>' />
       <asp:CheckBox ID="chkActive" runat="server" Text="Active" Checked='<%# Bind("Active") %>' />
-      <asp:Button ID="btnInsert" runat="server" CommandName="Insert" Text="Insert" />
+      <asp:Button ID="btnInsert" runat="server" CommandName="PerformInsert" Text="Insert" />
       <asp:Button ID="btnUpdate" runat="server" CommandName="Update" Text="Update" />
       <asp:Button ID="btnCancel" runat="server" CommandName="Cancel" Text="Cancel" CausesValidation="false" />
     </FormTemplate>

@@ -37,7 +37,7 @@
         OnDataBound="DropDownList_DataBound" SelectedValue='<%# GetAssignedState(Eval("StateID")) %>' />
       Zip <asp:TextBox ID="txtZip" runat="server" Text='<%# Bind("Zip") %>' />
       <asp:CheckBox ID="chkActive" runat="server" Text="Active" Checked='<%# Bind("Active") %>' />
-      <asp:Button ID="btnInsert" runat="server" CommandName="Insert" Text="Insert" />
+      <asp:Button ID="btnInsert" runat="server" CommandName="PerformInsert" Text="Insert" />
       <asp:Button ID="btnUpdate" runat="server" CommandName="Update" Text="Update" />
       <asp:Button ID="btnCancel" runat="server" CommandName="Cancel" Text="Cancel" CausesValidation="false" />
     </FormTemplate>

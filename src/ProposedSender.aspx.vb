@@ -65,7 +65,7 @@ Partial Public Class Apps_Lists_ProposedSender
                 BindGrid()
             Case RadGrid.FilterCommandName
                 BindGrid()
-            Case "Insert"
+            Case RadGrid.InsertCommandName
                 cp.ClearPolstDBListCache()
             Case RadGrid.UpdateCommandName
                 cp.ClearPolstDBListCache()

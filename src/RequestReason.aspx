@@ -18,7 +18,7 @@
     <FormTemplate>
       Name <asp:TextBox ID="txtName" runat="server" Text='<%# Bind("Name") %>' />
       <asp:CheckBox ID="chkActive" runat="server" Text="Active" Checked='<%# Bind("Active") %>' />
-      <asp:Button ID="btnInsert" runat="server" CommandName="Insert" Text="Insert" />
+      <asp:Button ID="btnInsert" runat="server" CommandName="PerformInsert" Text="Insert" />
       <asp:Button ID="btnUpdate" runat="server" CommandName="Update" Text="Update" />
       <asp:Button ID="btnCancel" runat="server" CommandName="Cancel" Text="Cancel" CausesValidation="false" />
     </FormTemplate>

@@ -45,7 +45,7 @@ Partial Public Class Apps_Lists_SignatureRelationship
 
             Select Case e.CommandName
                 ' Only Insert and Update clear the list cache.
-                Case "Insert"
+                Case RadGrid.InsertCommandName
                     logic.ClearPolstDBListCache()
 
                 Case "Update"

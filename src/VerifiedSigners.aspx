@@ -28,7 +28,7 @@
       Licenses <asp:TextBox ID="txtLicense" runat="server" Text='<%# Bind("Licenses") %>' />
       Licenses expire (yyyy-mm-dd) <telerik:RadDatePicker ID="dtLicenseExpireDate" runat="server" SelectedDate='<%# Bind("LicenseExpireDate") %>' />
       <asp:CheckBox ID="chkActive" runat="server" Text="Active" Checked='<%# Bind("Active") %>' />
-      <asp:Button ID="btnInsert" runat="server" CommandName="Insert" Text="Insert" />
+      <asp:Button ID="btnInsert" runat="server" CommandName="PerformInsert" Text="Insert" />
       <asp:Button ID="btnUpdate" runat="server" CommandName="Update" Text="Update" />
       <asp:Button ID="btnCancel" runat="server" CommandName="Cancel" Text="Cancel" CausesValidation="false" />
     </FormTemplate>

@@ -96,7 +96,7 @@ Partial Public Class Apps_Lists_VerifiedSigners
 
                 ' ItemCommand is raised before InsertCommand and UpdateCommand. The cache is
                 ' cleared even when the duplicate-name check later cancels the save.
-                Case "Insert"
+                Case RadGrid.InsertCommandName
                     logic.ClearPolstDBListCache()
 
                 Case "Update"

@@ -130,15 +130,20 @@ Public Class ListPageTests
         Assert.Equal(before + 1, Directory.GetFiles(mail, "*.eml").Length)
     End Sub
 
-    <Fact>
-    Public Sub Lookup_lists_are_cached_until_a_save()
+    <Theory>
+    <InlineData("MedicUnit.aspx", "chkActive", "on")>
+    <InlineData("Hospital.aspx", "chkActive", "on")>
+    <InlineData("ProposedSender.aspx", "chkActive", "on")>
+    <InlineData("VerifiedSigners.aspx", "ddlCert", "1")>
+    <InlineData("SignatureRelationship.aspx", "chkActive", "on")>
+    Public Sub Lookup_lists_are_cached_until_a_save(page As String, field As String, value As String)
         Dim renamed = Unique("Idaho")
         Dim doc = Post("MedicUnit.aspx", [Get]("MedicUnit.aspx"), "RadGrid1", "InitInsert")
         Try
             Query("UPDATE State SET Name = $1 WHERE Id = 'ID'", renamed)
             doc = Post("Hospital.aspx", [Get]("Hospital.aspx"), "RadGrid1", "InitInsert")
             Assert.DoesNotContain(renamed, doc)
-            doc = AddRecord("MedicUnit.aspx", [Get]("MedicUnit.aspx"), "txtName", Unique("Unit"))
+            doc = AddRecord(page, [Get](page), "txtName", Unique("Saved"), field, value)
             doc = Post("Hospital.aspx", [Get]("Hospital.aspx"), "RadGrid1", "InitInsert")
             Assert.Contains(renamed, doc)
         Finally

@@ -12,7 +12,7 @@ Public Class RadGrid
     Implements INamingContainer, IPostBackEventHandler
 
     Public Const InitInsertCommandName As String = "InitInsert"
-    Public Const InsertCommandName As String = "Insert"
+    Public Const InsertCommandName As String = "PerformInsert"
     Public Const UpdateCommandName As String = "Update"
     Public Const EditCommandName As String = "Edit"
     Public Const CancelCommandName As String = "Cancel"
