@@ -23,6 +23,7 @@ Partial Public Class Apps_Lists_NotFoundReason
             'Clear all sorting
             RadGrid1.MasterTableView.SortExpressions.Clear()
             RadGrid1.MasterTableView.GroupByExpressions.Clear()
+            RadGrid1.Rebind()
             ' Page indexes start at 0, so the last page is PageCount - 1. For example, 45 rows at
             ' 10 per page give PageCount 5 and index 4.
             RadGrid1.MasterTableView.CurrentPageIndex = RadGrid1.MasterTableView.PageCount - 1

@@ -29,7 +29,8 @@ Public Class Apps_Lists_PCP
             RadGrid1.MasterTableView.GroupByExpressions.Clear()
 
             ' Jump to the last page. For example, PageCount 5 gives index 4. PageCount comes from
-            ' the binding before this Rebind.
+            ' a first Rebind, so it counts rows added since the grid was last bound.
+            RadGrid1.Rebind()
             RadGrid1.MasterTableView.CurrentPageIndex = RadGrid1.MasterTableView.PageCount - 1
             RadGrid1.Rebind()
         End If

@@ -16,6 +16,7 @@ Partial Public Class Apps_Lists_RequestReason
         ElseIf e.Argument = "RebindAndNavigate" Then
             RadGrid1.MasterTableView.SortExpressions.Clear()
             RadGrid1.MasterTableView.GroupByExpressions.Clear()
+            RadGrid1.Rebind()
             RadGrid1.MasterTableView.CurrentPageIndex = RadGrid1.MasterTableView.PageCount - 1
             RadGrid1.Rebind()
         End If

@@ -18,6 +18,7 @@ Partial Public Class Apps_Lists_SignatureRelationship
         ElseIf e.Argument = "RebindAndNavigate" Then
             RadGrid1.MasterTableView.SortExpressions.Clear()
             RadGrid1.MasterTableView.GroupByExpressions.Clear()
+            RadGrid1.Rebind()
             ' The last page index is PageCount - 1, so 3 pages gives index 2.
             RadGrid1.MasterTableView.CurrentPageIndex = RadGrid1.MasterTableView.PageCount - 1
             RadGrid1.Rebind()
