@@ -55,7 +55,7 @@ Partial Public Class Apps_Lists_Hospital
     ''' Clears sorting and grouping and goes back to page 0, so a newly inserted record appears on
     ''' the first page.
     ''' </summary>
-    Private Sub BindAndNResetGrid()
+    Private Sub BindAndResetGrid()
         'Clear and reset sorting
         RadGrid1.MasterTableView.SortExpressions.Clear()
         RadGrid1.MasterTableView.GroupByExpressions.Clear()
@@ -81,7 +81,7 @@ Partial Public Class Apps_Lists_Hospital
             '    will be easy to find
             ' 2) Navigate to first page in grid to show item inserted.
         ElseIf e.Argument = "RebindAndNavigate" Then
-            BindAndNResetGrid()
+            BindAndResetGrid()
 
         End If
     End Sub
@@ -89,7 +89,7 @@ Partial Public Class Apps_Lists_Hospital
 
 #Region "RadGrid1_ItemInserted"
     Protected Sub RadGrid1_ItemInserted(source As Object, e As Telerik.Web.UI.GridInsertedEventArgs) Handles RadGrid1.ItemInserted
-        BindAndNResetGrid()
+        BindAndResetGrid()
     End Sub
 #End Region
 
@@ -191,7 +191,7 @@ Partial Public Class Apps_Lists_Hospital
 
             ' Closes the insert form before rebinding, otherwise the grid would render it again.
             RadGrid1.MasterTableView.IsItemInserted = False
-            BindAndNResetGrid()
+            BindAndResetGrid()
         Catch oExcept As Threading.ThreadAbortException
             ' Take no action, thrown from session.redirect
         Catch ex As Exception

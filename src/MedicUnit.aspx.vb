@@ -7,7 +7,7 @@ Imports Polst.BusinessLogic
 
 ''' <summary>
 ''' Code-behind for the medical unit list. The grid is bound in code rather than through a data
-''' source event, so every handler that changes grid state calls BindGrid or BindAndNResetGrid
+''' source event, so every handler that changes grid state calls BindGrid or BindAndResetGrid
 ''' itself.
 ''' </summary>
 Public Class Apps_Lists_MedicUnit
@@ -64,7 +64,7 @@ Public Class Apps_Lists_MedicUnit
     ''' Drops sorting and grouping and returns to the first page before rebinding, so after an
     ''' insert or a client reset the list shows in provider order from the top.
     ''' </summary>
-    Private Sub BindAndNResetGrid()
+    Private Sub BindAndResetGrid()
         RadGrid1.MasterTableView.SortExpressions.Clear()
         RadGrid1.MasterTableView.GroupByExpressions.Clear()
         RadGrid1.MasterTableView.CurrentPageIndex = 0
@@ -79,13 +79,13 @@ Public Class Apps_Lists_MedicUnit
             BindGrid()
 
         ElseIf e.Argument = "RebindAndNavigate" Then
-            BindAndNResetGrid()
+            BindAndResetGrid()
 
         End If
     End Sub
     Protected Sub RadGrid1_ItemInserted(source As Object, e As GridInsertedEventArgs) Handles RadGrid1.ItemInserted
 
-        BindAndNResetGrid()
+        BindAndResetGrid()
 
     End Sub
     Protected Sub RadGrid1_UpdateCommand(ByVal source As Object, ByVal e As Telerik.Web.UI.GridCommandEventArgs) Handles RadGrid1.UpdateCommand
@@ -184,7 +184,7 @@ Public Class Apps_Lists_MedicUnit
             MedicUnitProvider.UpsertMedicUnit(CType(MedicUnit, MedicUnit))
             ' Close the insert form before rebinding, or it stays open over the refreshed list.
             RadGrid1.MasterTableView.IsItemInserted = False
-            BindAndNResetGrid()
+            BindAndResetGrid()
         Catch thread As System.Threading.ThreadAbortException
             'Ignore Response.End
         Catch ex As Exception

@@ -26,7 +26,7 @@ Partial Public Class Apps_Lists_ProposedSender
     ''' Clears sorting and grouping and returns to the first page before rebinding, so the grid
     ''' starts over after a record is added or changed.
     ''' </summary>
-    Private Sub BindAndNResetGrid()
+    Private Sub BindAndResetGrid()
         RadGrid1.MasterTableView.SortExpressions.Clear()
         RadGrid1.MasterTableView.GroupByExpressions.Clear()
         RadGrid1.MasterTableView.CurrentPageIndex = 0
@@ -40,7 +40,7 @@ Partial Public Class Apps_Lists_ProposedSender
         If e.Argument = "Rebind" Then
             BindGrid()
         ElseIf e.Argument = "RebindAndNavigate" Then
-            BindAndNResetGrid()
+            BindAndResetGrid()
         End If
 
 
@@ -49,7 +49,7 @@ Partial Public Class Apps_Lists_ProposedSender
 
     Protected Sub RadGrid1_ItemInserted(ByVal source As Object, ByVal e As GridInsertedEventArgs) Handles RadGrid1.ItemInserted
 
-        BindAndNResetGrid()
+        BindAndResetGrid()
 
     End Sub
 
@@ -129,7 +129,7 @@ Partial Public Class Apps_Lists_ProposedSender
                 prop.UpsertProposedSender(current)
 
                 ' Rebinding runs only after a save, never when the duplicate check cancels it.
-                BindAndNResetGrid()
+                BindAndResetGrid()
 
 
             End If
@@ -184,7 +184,7 @@ Partial Public Class Apps_Lists_ProposedSender
                 ' Save new sender
                 prop.UpsertProposedSender(current)
 
-                BindAndNResetGrid()
+                BindAndResetGrid()
 
             End If
 

@@ -48,7 +48,7 @@ Partial Public Class Apps_Lists_VerifiedSigners
     End Sub
 
     'needed for inserting animation: Sys.WebForms.PageRequestManagerTimeoutException error
-    Private Sub BindAndNResetGrid()
+    Private Sub BindAndResetGrid()
         ' clear sort from grid so that it displays in the default page sort order
         RadGrid1.MasterTableView.SortExpressions.Clear()
         RadGrid1.MasterTableView.GroupByExpressions.Clear()
@@ -66,7 +66,7 @@ Partial Public Class Apps_Lists_VerifiedSigners
         If e.Argument = "Rebind" Then
             BindGrid()
         ElseIf e.Argument = "RebindAndNavigate" Then
-            BindAndNResetGrid()
+            BindAndResetGrid()
         End If
     End Sub
 
@@ -76,7 +76,7 @@ Partial Public Class Apps_Lists_VerifiedSigners
 
     Protected Sub RadGrid1_ItemInserted(ByVal source As Object, ByVal e As Telerik.Web.UI.GridInsertedEventArgs) Handles RadGrid1.ItemInserted
         'needed for inserting animation: Sys.WebForms.PageRequestManagerTimeoutException error
-        BindAndNResetGrid()
+        BindAndResetGrid()
     End Sub
     Protected Sub RadGrid1_ItemCommand(ByVal source As Object, ByVal e As Telerik.Web.UI.GridCommandEventArgs) Handles RadGrid1.ItemCommand
 
@@ -203,7 +203,7 @@ Partial Public Class Apps_Lists_VerifiedSigners
 
                     ' Show the list from the first page in default order so the new row is
                     ' visible.
-                    BindAndNResetGrid()
+                    BindAndResetGrid()
                 End If
 
             End If
