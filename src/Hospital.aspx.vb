@@ -101,7 +101,7 @@ Partial Public Class Apps_Lists_Hospital
                 Dim oHD As HospitalProvider = New HospitalProvider
                 ' Loads the stored record by its "Id" key so that only the fields on the form are
                 ' overwritten.
-                Dim item As Hospital = oHD.GetHospital(CType(CType(editForm, GridEditableItem).GetDataKeyValue("Id").ToString(), Integer))
+                Dim item As Hospital = oHD.GetHospital(CType(editForm.GetDataKeyValue("Id").ToString(), Integer))
 
                 ' Update object, any changes.
                 Dim ddlState As DropDownList = DirectCast(e.Item.FindControl("ddlState"), DropDownList)

@@ -130,7 +130,7 @@ Public Class Apps_Lists_MedicUnit
                 End If
                 MedicUnit.Active = DirectCast(e.Item.FindControl("chkActive"), CheckBox).Checked
 
-                MedicUnitProvider.UpsertMedicUnit(CType(MedicUnit, MedicUnit))
+                MedicUnitProvider.UpsertMedicUnit(MedicUnit)
                 ' The unit is saved by hand above. Cancelling stops the grid's own update
                 ' handling, so edit mode is closed and the grid is rebound here.
                 e.Canceled = True
@@ -181,7 +181,7 @@ Public Class Apps_Lists_MedicUnit
             MedicUnit.Active = DirectCast(e.Item.FindControl("chkActive"), CheckBox).Checked
 
             Dim MedicUnitProvider As MedicUnitProvider = New MedicUnitProvider
-            MedicUnitProvider.UpsertMedicUnit(CType(MedicUnit, MedicUnit))
+            MedicUnitProvider.UpsertMedicUnit(MedicUnit)
             ' Close the insert form before rebinding, or it stays open over the refreshed list.
             RadGrid1.MasterTableView.IsItemInserted = False
             BindAndResetGrid()

@@ -92,7 +92,7 @@ Partial Public Class Apps_Lists_ProposedSender
             ' The record being edited is excluded by Id, so saving a record under its own name is
             ' not treated as a duplicate.
             Dim check = (From itm In lst
-                            Where itm.Id <> (CType(editedItem.GetDataKeyValue("Id"), String)).ToString AndAlso (itm.Name.ToLower() = EditName.Text.Trim().ToLower())
+                            Where itm.Id <> CType(editedItem.GetDataKeyValue("Id"), String) AndAlso (itm.Name.ToLower() = EditName.Text.Trim().ToLower())
                             ).FirstOrDefault()
 
             If Not IsNothing(check) Then

@@ -119,7 +119,7 @@ Partial Public Class Apps_Lists_VerifiedSigners
             If Not e.Canceled Then
                 If Page.IsValid Then
                     Dim editedItem As GridEditFormItem = e.Item
-                    Dim txtName As System.Web.UI.WebControls.TextBox = TryCast(editedItem.FindControl("txtName"), System.Web.UI.WebControls.TextBox)
+                    Dim txtName As TextBox = TryCast(editedItem.FindControl("txtName"), TextBox)
                     ' full refresh of grid objects
                     Dim logic As New SigningPhysProvider
                     Dim physList = logic.GetSigningPhyss
@@ -177,7 +177,7 @@ Partial Public Class Apps_Lists_VerifiedSigners
     Protected Sub RadGrid1_InsertCommand(ByVal source As Object, ByVal e As Telerik.Web.UI.GridCommandEventArgs) Handles RadGrid1.InsertCommand
         Try
             If Page.IsValid Then
-                Dim txtName As System.Web.UI.WebControls.TextBox = TryCast(e.Item.FindControl("txtName"), System.Web.UI.WebControls.TextBox)
+                Dim txtName As TextBox = TryCast(e.Item.FindControl("txtName"), TextBox)
                 ' full refresh of grid objects
                 Dim logic As New SigningPhysProvider
                 Dim physList = logic.GetSigningPhyss
