@@ -52,8 +52,8 @@ Partial Public Class Apps_Lists_VerifiedSigners
         ' clear sort from grid so that it displays in the default page sort order
         RadGrid1.MasterTableView.SortExpressions.Clear()
         RadGrid1.MasterTableView.GroupByExpressions.Clear()
-        ' Go back to the first page as well, unlike the other list pages, which jump to the last
-        ' page.
+        ' Go back to the first page as well, like the other grids bound in code. The grids bound
+        ' through ods1 jump to the last page instead.
         RadGrid1.MasterTableView.CurrentPageIndex = 0
         BindGrid()
 
